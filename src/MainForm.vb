@@ -1131,7 +1131,7 @@ My.Application.Info.AssemblyName, MessageBoxButtons.OK, MessageBoxIcon.Informati
     Private Function EXEPath() As String
         Dim s As String = My.Application.Info.DirectoryPath
 
-        If s <> "" AndAlso Strings.Right(FilePath, 1) <> "\" Then s &= "\"
+        If s <> "" AndAlso Strings.Right(s, 1) <> "\" Then s &= "\"
         s &= My.Application.Info.AssemblyName
         EXEPath = s
     End Function
