@@ -26,11 +26,12 @@ Public MustInherit Class FormTest
         Return Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), "FileXare." & Guid.NewGuid().ToString("N"))).FullName
     End Function
     '----------------------------------------------------------------------
-    'A new window; its command line is the test host's, so Address replaces the one it read there.
+    'A new window. It reads the test host's command line, whose last word it would dial as an address:
+    'Address replaces that word before the first tick, or with none the dial is called off.
     Protected Function Open(Optional ByVal Address As String = Nothing) As FileXare.MainForm
         Dim f As New FileXare.MainForm
         Forms.Add(f) : f.Show()
-        If Address IsNot Nothing Then f.Url.Text = Address
+        If Address Is Nothing Then f.mnDisconnect.PerformClick() Else f.Url.Text = Address
         Return f
     End Function
     '----------------------------------------------------------------------

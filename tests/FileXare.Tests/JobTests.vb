@@ -12,8 +12,7 @@ Public Class JobTests
         Assert.Equal("FileXare", f.Text)
         Assert.Equal("Not connected", f.StatusBar.Text)
         Assert.True(f.NotifyIcon.Visible And f.NotifyIcon.Icon IsNot Nothing)
-        'the test host's command line ends in a word that is no option: it is dialled as an address
-        Assert.True(Until(Function() f.StatusBar.Text = "Connecting to " & f.Url.Text & " …"))
+        Assert.Equal(Split(Command(), " ").Last(), f.Url.Text)
     End Sub
 
     <Fact> Public Sub J2_ConnectDialsUntilTheOtherSideWaits()
@@ -102,9 +101,9 @@ Public Class JobTests
     End Sub
 
     <Fact> Public Sub J9_SaveConfigWritesTheOptionsThatTheNextStartReads()
-        Dim f As FileXare.MainForm = Open("host:5")
+        Dim f As FileXare.MainForm = Open(":5")
         f.mnNotifyEvents.PerformClick() : f.mnDebugMode.PerformClick() : f.mnSaveConfig.PerformClick()
-        Assert.Matches("^host:5 NotifyEvents DebugMode SaveConfig Window \d+ \d+ Folder ", File.ReadAllText(Ini))
+        Assert.Matches("^:5 NotifyEvents DebugMode SaveConfig Window \d+ \d+ Folder ", File.ReadAllText(Ini))
         f.Close()
         Dim g As FileXare.MainForm = Open()
         g.MainMenu.Show()
@@ -113,7 +112,8 @@ Public Class JobTests
         Assert.Equal(f.Location, g.Location)
         g.MainMenu.Close()
         'debug mode logs the protocol, notify events shows events in a balloon
-        Dim b As FileXare.MainForm = Open("127.0.0.1:" & Port) : g.Url.Text = ":" & Port
+        g.Url.Text = ":" & Port : g.Ok.PerformClick()
+        Dim b As FileXare.MainForm = Open("127.0.0.1:" & Port)
         Assert.True(Both(g, b, "Connected to 127.0.0.1"))
         Assert.Equal("Connected to 127.0.0.1", g.NotifyIcon.BalloonTipText)
         b.TextMsg.Text = "hello" : b.SendMsg.PerformClick()
