@@ -62,6 +62,7 @@ Public Class MainForm
     Private Const LenName As Integer = 16
     Private Const LenPass As Integer = 8 * LenName
     Private Const UpdateTime As Double = 0.5 '0.5 seconds
+    Private Const RetryTime As Integer = 1000 '1 second between refused connects
     Private Const Interval As Integer = 20
     Private Const BalloonTime As Integer = 15 * 1000
     Private Const Part As String = ".part"
@@ -330,14 +331,21 @@ Public Class MainForm
 #Region " Timer.Events "
     '----------------------------------------------------------------------
     Private Sub AsyncConnect(ByVal result As IAsyncResult)
+        Dim Sock As TcpClient = CType(result.AsyncState, TcpClient) 'ClientSock may be closed or dropped meanwhile
+
         Try
-            ClientSock.EndConnect(result)
+            Sock.EndConnect(result)
             IsConnect = True
         Catch
         End Try
 
-        If Not IsConnect AndAlso Not (ClientSock Is Nothing) Then _
-            ClientSock.BeginConnect(Server, Port, AddressOf AsyncConnect, 0)
+        If Not IsConnect AndAlso Not (ClientSock Is Nothing) Then
+            Thread.Sleep(RetryTime)
+            Try
+                Sock.BeginConnect(Server, Port, AddressOf AsyncConnect, Sock)
+            Catch
+            End Try
+        End If
     End Sub
     '----------------------------------------------------------------------
     Private Sub Timer_Tick(ByVal sender As Object, ByVal e As System.EventArgs) Handles Timer.Tick
@@ -505,7 +513,7 @@ Checked:
                     'Note: request connection once for each TcpClient
                     IsConnect = False
                     If Not ClientSock.Connected Then
-                        ClientSock.BeginConnect(Server, Port, AddressOf AsyncConnect, 0)
+                        ClientSock.BeginConnect(Server, Port, AddressOf AsyncConnect, ClientSock)
                         GoTo check
                     End If
                 Case NetStatus.Connected

@@ -20,9 +20,10 @@ Public Class JobTests
         Assert.True(Until(Function() a.StatusBar.Text = "Waiting for connection …"))
         a.Ok.PerformClick()
         Assert.True(Until(Function() a.StatusBar.Text = "Not connected"))
-        Dim b As FileXare.MainForm = Open("127.0.0.1:" & Port)
+        Dim b As FileXare.MainForm = Open("127.0.0.1:" & Port), Cpu As TimeSpan = Process.GetCurrentProcess().TotalProcessorTime
         Until(Function() False, 1)
         Assert.Equal("Connecting to 127.0.0.1 …", b.StatusBar.Text)
+        Assert.InRange((Process.GetCurrentProcess().TotalProcessorTime - Cpu).TotalSeconds, 0, 0.5) 'a refused dial is retried, not spun
         a.Ok.PerformClick()
         Assert.True(Both(a, b, "Connected to 127.0.0.1"))
         Assert.Equal("Disconnect", a.Ok.Text) : Assert.Equal("Disconnect", b.Ok.Text)
