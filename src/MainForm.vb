@@ -67,6 +67,7 @@ Public Class MainForm
     Private Const BalloonTime As Integer = 15 * 1000
     Private Const Part As String = ".part"
     Private Const vbCrCr As String = vbCr & vbCr
+    Private ReadOnly Latin1 As System.Text.Encoding = System.Text.Encoding.GetEncoding(28591) 'one char for each byte
 
     Private IsExit, IsBusy, IsAccept, IsConnect, IsRead As Boolean
     Private IsDebug, IsNotifyEvents, IsNotifyMessages, IsPlaySounds As Boolean
@@ -796,7 +797,7 @@ FileData:
             If SendCmd("QUIT") Then GoTo stop1
             GoTo list1
 rec7:
-            Mid(Data, 1, n2) = System.Text.Encoding.Default.GetString(DataBytes, 0, n2)
+            Data = Latin1.GetString(DataBytes, 0, n2)
             If SendCmd("DATA", Data, n1) Then GoTo stop1
             FilePos = FilePos + CDbl(n1) : FileLeft = FileLeft - CDbl(n1)
             FileSpeed = FileSpeed + CDbl(n1) : FileT2 = TimerEx() - FileT1
@@ -864,7 +865,7 @@ check:
                     nb1 = DataStream.Read(DataBytes, p1, nb2)
                     p1 += nb1 : nb2 -= nb1
                 Loop While nb2 > 0 And nb1 > 0
-                Mid(Data, 1, DataSize) = System.Text.Encoding.Default.GetString(DataBytes, 0, DataSize)
+                Data = System.Text.Encoding.Default.GetString(DataBytes, 0, DataSize)
                 ReceiveData = nb2 <> 0
             Catch
                 ReceiveData = True
@@ -883,9 +884,14 @@ check:
     '----------------------------------------------------------------------
     Private Function SendCmd(Optional ByRef Cmd As String = "EXIT", Optional ByRef Data As String = "", _
         Optional ByVal DataSize As Integer = 0) As Boolean
+        Dim Bytes As String = Data 'the data as sent, one char for each byte
 
         If DataSize <= 0 Then DataSize = Len(Data)
         If DataSize > MaxData Then DataSize = MaxData : Data = Strings.Left(Data, DataSize)
+        If UCase(Cmd) <> "DATA" Then
+            Bytes = Latin1.GetString(System.Text.Encoding.Default.GetBytes(Strings.Left(Data, DataSize)))
+            DataSize = Math.Min(Len(Bytes), MaxData)
+        End If
 
         If IsDebugMode Then
             If UCase(Cmd) = "DATA" Then
@@ -897,15 +903,15 @@ check:
 
         Cmd = Format(DataSize, FmtData) & Cmd
         If DataSize > 0 Then
-            If DataSize = Len(Data) Then
-                Cmd += Data
+            If DataSize = Len(Bytes) Then
+                Cmd += Bytes
             Else
-                Cmd += Strings.Left(Data, DataSize)
+                Cmd += Strings.Left(Bytes, DataSize)
             End If
         End If
 
         Try
-            DataStream.Write(System.Text.Encoding.Default.GetBytes(Cmd), 0, Len(Cmd))
+            DataStream.Write(Latin1.GetBytes(Cmd), 0, Len(Cmd))
             SendCmd = False
         Catch
             SendCmd = True
