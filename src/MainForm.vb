@@ -1200,6 +1200,7 @@ My.Application.Info.AssemblyName, MessageBoxButtons.OK, MessageBoxIcon.Informati
         Try
             File.Move(Src, Dst)
         Catch
+            Message("Error writing file: " & Dst, True)
         End Try
     End Sub
     '----------------------------------------------------------------------
