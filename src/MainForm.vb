@@ -1308,9 +1308,9 @@ My.Application.Info.AssemblyName, MessageBoxButtons.OK, MessageBoxIcon.Informati
                     Me.Left = ParamN(Cmd)
                     Me.Top = ParamN(Cmd)
                 ElseIf x = "folder" Then
-                    Cmd = Trim(Cmd)
-                    If Cmd <> "" Then _
-                        Environment.CurrentDirectory = Cmd
+                    s = Trim(Cmd) : Cmd = ""
+                    If s <> "" Then _
+                        Environment.CurrentDirectory = s
                     Exit While
                 Else
                     Url.Text = s
