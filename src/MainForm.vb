@@ -370,8 +370,8 @@ Connect:
                     ServerSock = Nothing
                     DataStream = Nothing
                     FileStream = Nothing
-                    Header = Space(8) : Data = Space(MaxData)
-                    ReDim HeaderBytes(8), DataBytes(MaxData)
+                    Header = Space(LenHeader) : Data = Space(MaxData)
+                    ReDim HeaderBytes(LenHeader), DataBytes(MaxData)
                     UserName = "" : PassWord = ""
 
                     Server = Url.Text 'Server is used below for asynchronous resolve
