@@ -593,7 +593,7 @@ Connected:
                     End If
                     If FileSeek > FileSize Then _
                         FileSeek = FileSize : TruncateFile(FileStream, FileSeek)
-                    FilePos = CDbl(FileSeek) : FileLeft = CDbl(FileSize - FilePos)
+                    FilePos = FileSeek : FileLeft = FileSize - FilePos
                     If FileSize <= 0 Then GoTo Next1
 
                     If SendCmd("SEEK", CStr(FileSeek)) Then GoTo stop1
@@ -629,8 +629,8 @@ FileError:
                     If SendCmd("QUIT") Then GoTo stop1
                     GoTo rec2
 io1:
-                    FilePos += CDbl(l) : FileLeft -= CDbl(l)
-                    FileSpeed += CDbl(l) : FileT2 = TimerEx() - FileT1
+                    FilePos += l : FileLeft -= l
+                    FileSpeed += l : FileT2 = TimerEx() - FileT1
                     If FileT2 <= UpdateTime Then GoTo Next1
                     FileT1 = TimerEx() : UpdateProgress()
                 Case "STOP"
@@ -799,8 +799,8 @@ FileData:
 rec7:
             Data = Latin1.GetString(DataBytes, 0, n2)
             If SendCmd("DATA", Data, n1) Then GoTo stop1
-            FilePos = FilePos + CDbl(n1) : FileLeft = FileLeft - CDbl(n1)
-            FileSpeed = FileSpeed + CDbl(n1) : FileT2 = TimerEx() - FileT1
+            FilePos = FilePos + n1 : FileLeft = FileLeft - n1
+            FileSpeed = FileSpeed + n1 : FileT2 = TimerEx() - FileT1
             If FileT2 > UpdateTime Then
                 FileT1 = TimerEx() : UpdateProgress()
             End If
@@ -943,7 +943,7 @@ check:
     Private Sub UpdateProgress()
         Dim Percent As Double, Speed As String = "", Time1 As Double, Time2 As String = ""
         If FileT2 <= 0 Then FileSpeed = 0 Else FileSpeed /= FileT2
-        If FileSize > 0 Then Percent = CDbl(FilePos / FileSize * 100)
+        If FileSize > 0 Then Percent = FilePos / FileSize * 100
 
         If FileSpeed >= 1 Then
             Time1 = (FileSize - FilePos) / FileSpeed
