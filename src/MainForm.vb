@@ -127,6 +127,7 @@ Public Class MainForm
 
         Mode = NetMode.Quit
         Timer_Tick(Nothing, Nothing)
+        NotifyIcon.Dispose()
         If IsSaveConfig And Not IsDebug Then SaveCommands() 'save
     End Sub
     '----------------------------------------------------------------------
